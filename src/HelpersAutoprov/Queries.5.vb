@@ -74,6 +74,7 @@ Partial Public Class Queries
     End Class
 
     Private Class Common
+        Inherits HelpersObnorelPublic.Common
         ''' <summary>
         ''' Builds "fieldName &gt; now" using the local clock, with the date literal syntax of the
         ''' active backend: quoted for MySQL, wrapped in # for OleDb, and bare for SQLite.
@@ -234,6 +235,7 @@ Partial Public Class Queries
     End Class
 
     Public Class DB
+        Inherits Global.HelpersAutoprov.DB
         Public Class Files
             Public Shared Function GetFiles(schemeGUID As String, withFilesBytes As Boolean) As List(Of AutoprovLibs.v2.Structures.DB.File)
                 Dim fields As New ArrayList
