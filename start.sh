@@ -7,6 +7,7 @@ top=$(cd "$(dirname "$0")" && pwd)
 port=${PORT:-8080}
 fcgi=${FCGI_PORT:-9000}
 run=/tmp/autoprov-host
+mkdir -p "$run"
 
 mysqladmin ping >/dev/null 2>&1 || service mariadb start >/dev/null
 mysql -u root <<'SQL'
@@ -18,14 +19,12 @@ SQL
 [ -f "$top/src/bin/App.dll" ] || dotnet build "$top/src" -v q -nologo
 
 # libParams reads base_params.xml from C:\NinjaAutoprovAppData\, a folder of that literal name
-# under the host's working folder (src/).
-mkdir -p "$top/src/C:\\NinjaAutoprovAppData\\"
-cp "$top/src/base_params.xml" "$top/src/C:\\NinjaAutoprovAppData\\base_params.xml"
-
-mkdir -p "$run"
+# under the host's working folder ($run).
+mkdir -p "$run/C:\\NinjaAutoprovAppData\\"
+cp "$top/src/base_params.xml" "$run/C:\\NinjaAutoprovAppData\\/base_params.xml"
 pkill -f "fastcgi-mono-server4.exe.*tcp:127.0.0.1:$fcgi" 2>/dev/null || true
 [ -f "$run/nginx.pid" ] && kill "$(cat "$run/nginx.pid")" 2>/dev/null || true
-cd "$top/src"
+cd "$run"
 nohup fastcgi-mono-server4 /applications=/:"$top/src" /socket=tcp:127.0.0.1:"$fcgi" >"$run/fastcgi.log" 2>&1 &
 cat >"$run/nginx.conf" <<CONF
 pid $run/nginx.pid;

@@ -106,6 +106,7 @@ Partial Public Class SQL2
                 Public Sub New(name As String, type As FieldType, Optional after As String = "", Optional autoUpdate As Boolean = False, Optional defaultValue As String = "", Optional primaryKey As Boolean = False, Optional autoIncrement As Boolean = False, Optional comment As String = "")
                     MyBase.New(name, SqlType(type), defaultValue, primaryKey)
                     Me.After = after
+                    If defaultValue = "" AndAlso ColumnType = "TINYINT(1)" Then Me.DefaultValue = "0"
                     If autoUpdate AndAlso ColumnType.StartsWith("TIMESTAMP") Then ColumnType &= " ON UPDATE CURRENT_TIMESTAMP"
                     If autoIncrement Then ColumnType &= " AUTO_INCREMENT"
                     If comment > "" Then ColumnType &= String.Format(" COMMENT '{0}'", Replace(comment, "'", "''"))

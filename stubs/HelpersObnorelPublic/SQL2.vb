@@ -1,7 +1,8 @@
 ' Stand-in for SQL2 of the outside helper library HelpersObnorelPublic, which cannot be had:
 ' only the members the project calls. MySQL runs on MySqlConnector (MariaDB), SQLite on
 ' Mono.Data.Sqlite; the OleDB (Microsoft Access) kind cannot run here, so it runs on an SQLite file.
-' The kind comes from the appSetting "DbType", the connection from the connection string "Autoprov".
+' The kind comes from the appSetting "DbType", the connection from the connection string "Autoprov",
+' both read once.
 Imports System.Configuration
 Imports System.Data.Common
 Imports System.Text
@@ -29,12 +30,15 @@ Public Class SQL2
         End Sub
     End Class
 
+    Private Shared ReadOnly pDbType As dbTypes = CType([Enum].Parse(GetType(dbTypes), ConfigurationManager.AppSettings("DbType"), True), dbTypes)
+    Private Shared ReadOnly pConnectionString As String = ConfigurationManager.ConnectionStrings("Autoprov").ConnectionString
+
     Public Shared Function GetDbType() As dbTypes
-        Return CType([Enum].Parse(GetType(dbTypes), ConfigurationManager.AppSettings("DbType"), True), dbTypes)
+        Return pDbType
     End Function
 
     Private Shared Function Connect() As DbConnection
-        Dim connectionString As String = ConfigurationManager.ConnectionStrings("Autoprov").ConnectionString
+        Dim connectionString As String = pConnectionString
         Dim conn As DbConnection
         If GetDbType() = dbTypes.mySql Then
             conn = New MySqlConnector.MySqlConnection(connectionString)
