@@ -10,6 +10,13 @@ Public Class LicensingTests
     Private ReadOnly Host As String = "http://127.0.0.1:" & If(Environment.GetEnvironmentVariable("PORT"), "8080")
     Private Const Customer As String = "4060000"
 
+    Public Sub New()
+        ' The host checks its database at its first request: that makes the tables seeded below.
+        Using client As New Net.WebClient
+            client.DownloadString(Host & "/aes")
+        End Using
+    End Sub
+
     Private Function Ask(requ As Integer, data As String) As XElement
         Dim url As String = String.Format("{0}/licensing?requ={1}&data={2}&do_not_encrypt_response", Host, requ, Uri.EscapeDataString(Cloud.AESCrypto.Encryption.String2String(data)))
         Using client As New Net.WebClient
