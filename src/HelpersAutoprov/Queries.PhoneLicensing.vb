@@ -63,13 +63,12 @@ Partial Public Class Queries
         Private Shared Function GetLicenseCodes(sql As StringBuilder, ParamArray values() As Object) As List(Of LicenseCode)
             Dim table As DataTable = SQL2.GetDataTable(sql, values)
             Dim licenses As List(Of LicenseCode) = HelpersObnorelPublic.Data.DataTableToList(Of LicenseCode)(table)
+            Dim phonesSql As New StringBuilder
+            phonesSql.AppendFormat("SELECT * FROM {0} WHERE LicenseKey=@p0", dbTables.LicenseCodesPhoneIDs)
+            Dim paramsSql As New StringBuilder
+            paramsSql.AppendFormat("SELECT Params FROM {0} WHERE LicenseCodeGUID=@p0", dbTables.LicenseCodesParams)
             For n As Integer = 0 To licenses.Count - 1
-                Dim phonesSql As New StringBuilder
-                phonesSql.AppendFormat("SELECT * FROM {0} WHERE LicenseKey=@p0", dbTables.LicenseCodesPhoneIDs)
                 licenses(n).LicenseCodePhoneIds = HelpersObnorelPublic.Data.DataTableToList(Of LicenseCodePhoneId)(SQL2.GetDataTable(phonesSql, licenses(n).LicenseKey))
-
-                Dim paramsSql As New StringBuilder
-                paramsSql.AppendFormat("SELECT Params FROM {0} WHERE LicenseCodeGUID=@p0", dbTables.LicenseCodesParams)
                 For Each row As DataRow In SQL2.GetDataTable(paramsSql, table.Rows(n)("GUID")).Rows
                     For Each param In New AutoprovLibs.v2.libParams(row("Params").ToString).AprParams
                         licenses(n).LicenseCodeParams.Add(New LicenseCodeParam With {.Name = param.Name, .Value = param.Value})

@@ -38,12 +38,11 @@ Public Class SQL2
     End Function
 
     Private Shared Function Connect() As DbConnection
-        Dim connectionString As String = pConnectionString
         Dim conn As DbConnection
         If GetDbType() = dbTypes.mySql Then
-            conn = New MySqlConnector.MySqlConnection(connectionString)
+            conn = New MySqlConnector.MySqlConnection(pConnectionString)
         Else
-            conn = New Mono.Data.Sqlite.SqliteConnection(connectionString)
+            conn = New Mono.Data.Sqlite.SqliteConnection(pConnectionString)
         End If
         conn.Open()
         Return conn
