@@ -22,10 +22,11 @@ SQL
 # under the host's working folder ($run).
 mkdir -p "$run/C:\\NinjaAutoprovAppData\\"
 cp "$top/src/base_params.xml" "$run/C:\\NinjaAutoprovAppData\\/base_params.xml"
-pkill -f "fastcgi-mono-server4.exe.*tcp:127.0.0.1:$fcgi" 2>/dev/null || true
+[ -f "$run/fastcgi.pid" ] && kill "$(cat "$run/fastcgi.pid")" 2>/dev/null || true
 [ -f "$run/nginx.pid" ] && kill "$(cat "$run/nginx.pid")" 2>/dev/null || true
 cd "$run"
 nohup fastcgi-mono-server4 /applications=/:"$top/src" /socket=tcp:127.0.0.1:"$fcgi" >"$run/fastcgi.log" 2>&1 &
+echo $! >"$run/fastcgi.pid"
 cat >"$run/nginx.conf" <<CONF
 pid $run/nginx.pid;
 error_log $run/nginx-error.log;

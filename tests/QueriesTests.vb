@@ -18,9 +18,10 @@ Public Class QueriesTests
     End Sub
 
     <Fact>
-    Public Sub Poll_data_leaves_out_inactive_deleted_and_expired_rows_on_MariaDB_and_SQLite()
+    Public Sub Poll_data_leaves_out_inactive_deleted_and_expired_rows_on_MariaDB_SQLite_and_oleDB()
         TestDb.InEmptyDb("mySql", AddressOf CheckPollData)
         TestDb.InEmptyDb("SQLite", AddressOf CheckPollData)
+        TestDb.InEmptyDb("oleDB", AddressOf CheckPollData)
     End Sub
 
     Private Shared Sub CheckPollData()
@@ -52,10 +53,23 @@ Public Class QueriesTests
     <Fact>
     Public Sub Brand_salts_profiles_first_agent_and_files_come_from_their_tables()
         TestDb.InEmptyDb("mySql", AddressOf CheckSchemeData)
+        TestDb.InEmptyDb("SQLite", AddressOf CheckFiles)
+    End Sub
+
+    Private Shared Sub CheckFiles()
+        CheckDb()
+        TestDb.Insert(dbTables.ninja_files, "GUID", "f1", "SchemeGUID", "b1", "FileName", "a.txt", "FileSize", 2, "FileBytes", New Byte() {1, 2})
+        TestDb.Insert(dbTables.ninja_files, "GUID", "f2", "SchemeGUID", "b1", "FileName", "", "FileSize", 1, "FileBytes", New Byte() {1})
+        TestDb.Insert(dbTables.ninja_files, "GUID", "f3", "SchemeGUID", "b1", "FileName", "b.txt", "FileSize", 0)
+        TestDb.Insert(dbTables.ninja_files, "GUID", "f4", "SchemeGUID", "b2", "FileName", "c.txt", "FileSize", 1, "FileBytes", New Byte() {1})
+        Dim listed As File = Queries.DB.Files.GetFiles("b1", False).Single
+        Assert.Equal({"f1", "a.txt", "2"}, {listed.GUID, listed.FileName, listed.FileSize.ToString})
+        Assert.Null(listed.FileBytes)
+        Assert.Equal({CByte(1), CByte(2)}, Queries.DB.Files.GetFiles("b1", True).Single.FileBytes)
     End Sub
 
     Private Shared Sub CheckSchemeData()
-        CheckDb()
+        CheckFiles()
         Assert.True(Queries.GlobalQueries.GetFirstAgentGUID() = "")
         Queries.CheckDB.CheckDefaultAgent()
         Assert.Equal(Guids(HelpersObnorelPublic.SQL2.SELECT_FROM_TABLE(DB.GetTableName(dbTables.ninja_agents))), {Queries.GlobalQueries.GetFirstAgentGUID()})
@@ -77,15 +91,6 @@ Public Class QueriesTests
         Assert.Equal({"\WebApp\ParamSalt=wrongtype", "\A=1"}, allProfiles(1).AprParams.Select(Function(x) x.Name & "=" & x.Value))
         Assert.False(Profiles.GetProfile("b1").Scheme.active)
         Assert.Equal("", Profiles.GetProfile("n1").Scheme.GUID)
-
-        TestDb.Insert(dbTables.ninja_files, "GUID", "f1", "SchemeGUID", "b1", "FileName", "a.txt", "FileSize", 2, "FileBytes", New Byte() {1, 2})
-        TestDb.Insert(dbTables.ninja_files, "GUID", "f2", "SchemeGUID", "b1", "FileName", "", "FileSize", 1, "FileBytes", New Byte() {1})
-        TestDb.Insert(dbTables.ninja_files, "GUID", "f3", "SchemeGUID", "b1", "FileName", "b.txt", "FileSize", 0)
-        TestDb.Insert(dbTables.ninja_files, "GUID", "f4", "SchemeGUID", "b2", "FileName", "c.txt", "FileSize", 1, "FileBytes", New Byte() {1})
-        Dim listed As File = Queries.DB.Files.GetFiles("b1", False).Single
-        Assert.Equal({"f1", "a.txt", "2"}, {listed.GUID, listed.FileName, listed.FileSize.ToString})
-        Assert.Null(listed.FileBytes)
-        Assert.Equal({CByte(1), CByte(2)}, Queries.DB.Files.GetFiles("b1", True).Single.FileBytes)
     End Sub
 
     <Fact>

@@ -88,7 +88,7 @@ Partial Public Class Queries
                 orderedFields.Add(New TPSQL.SQLite.CheckDB.TableField("GUID", TPSQL.SQLite.CheckDB.FieldType.TEXT, "", True, False))
                 orderedFields.Add(New TPSQL.SQLite.CheckDB.TableField("SchemeGUID", TPSQL.SQLite.CheckDB.FieldType.TEXT, "", False, False))
                 orderedFields.Add(New TPSQL.SQLite.CheckDB.TableField("FileName", TPSQL.SQLite.CheckDB.FieldType.TEXT, "", False, False))
-                orderedFields.Add(New TPSQL.SQLite.CheckDB.TableField("FileSize", TPSQL.SQLite.CheckDB.FieldType.DATE, "0", False, False))
+                orderedFields.Add(New TPSQL.SQLite.CheckDB.TableField("FileSize", TPSQL.SQLite.CheckDB.FieldType.NUMERIC, "0", False, False))
                 orderedFields.Add(New TPSQL.SQLite.CheckDB.TableField("FileBytes", TPSQL.SQLite.CheckDB.FieldType.BLOB, "", False, False))
                 ' This default is recomputed on every run. It uses the same call and arguments as
                 ' the logs and poll tables, so all of their earliest-date defaults are built the

@@ -49,10 +49,12 @@ Public Class SQL2
     End Function
 
     ''' <summary>
-    ''' Runs sql with values bound to @p0, @p1 …; SQLite gets dates as the text SQLiteDate writes.
+    ''' Runs sql with values bound to @p0, @p1 …; SQLite gets dates as the text SQLiteDate writes,
+    ''' and on the oleDB kind an Access date literal #…# in the form OleDbDate writes becomes that text.
     ''' </summary>
     Private Shared Function NewCommand(conn As DbConnection, sql As String, values As IList) As DbCommand
         Dim cmd As DbCommand = conn.CreateCommand()
+        If GetDbType() = dbTypes.oleDB Then sql = RegularExpressions.Regex.Replace(sql, "#(\d{4}-\d\d-\d\d( \d\d:\d\d:\d\d)?)#", "'$1'")
         cmd.CommandText = sql
         For n As Integer = 0 To values.Count - 1
             Dim parameter As DbParameter = cmd.CreateParameter()
