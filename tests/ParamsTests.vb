@@ -72,8 +72,11 @@ Public Class ParamsTests
         Assert.Empty(empty.AprParams)
         Assert.Null(empty.BaseParams)
 
+        params.AprParams.Add(New libParams.AprParam("\Accounts\Account_1\Username=bob"))
         params.ConcatXmlParamsAndSkips()
         Assert.Equal({"\System\MaxProxies=2", "\System\AutoUpdate=1"}, Pairs(params.AprParams.Take(2).ToList))
+        Assert.Equal({"\Accounts\Account_1\DisplayName=", "\Accounts\Account_1\Username=bob"}, Pairs(params.AprParams.Skip(7).Take(2).ToList))
+        Assert.DoesNotContain("\Accounts\Account_1\Username", params.AprSkipList.Select(Function(x) x.Name))
         Assert.Equal({"\System\AutoUpdate", "", "\System\WelcomeText"}, params.AprSkipList.Take(3).Select(Function(x) x.Name))
     End Sub
 

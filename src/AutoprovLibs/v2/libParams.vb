@@ -313,6 +313,7 @@ Public Class libParams
 
         Dim readFileError As Exception = Nothing
         Dim xmlContent As String = InOut.ReadTextData(fileName, readFileError)
+        If readFileError IsNot Nothing Then Throw readFileError
 
         Dim tempBaseParams As Structures.BaseParams = HelpersObnorelPublic.Data.XMLtoGeneric(Of Structures.BaseParams)(xmlContent, "xwcg", Nothing)
 
@@ -635,18 +636,19 @@ Public Class libParams
     ''' <summary>
     ''' Replaces both lists entirely, in XML group order. Params absent from the XML are dropped and
     ''' the previous skip list is discarded. Every XML param with no stored value gets an ALWAYS
-    ''' skip. Params of disabled groups are included, and a name repeated in the XML appears
-    ''' repeatedly.
+    ''' skip. An account group's params go by their account's name (\Accounts\Account_n\…).
+    ''' Params of disabled groups are included, and a name repeated in the XML appears repeatedly.
     ''' </summary>
     Public Sub ConcatXmlParamsAndSkips()
         Dim aprP As New List(Of AprParam)
         Dim aprS As New List(Of AprSkip)
         For Each grp In BaseParams.Params.Groups
             For Each prm In grp.Params
-                Dim findParam As AprParam = AprParams.Find(Function(x) Common.StringsEqual(x.Name, prm.ParamName))
+                Dim paramName As String = If(grp.IsAccountManagment, prm.ParamName.Replace("\Accounts\Account\", String.Format("\Accounts\Account_{0}\", grp.AccountManagmentIndex)), prm.ParamName)
+                Dim findParam As AprParam = AprParams.Find(Function(x) Common.StringsEqual(x.Name, paramName))
                 If findParam Is Nothing Then
-                    aprP.Add(New AprParam With {.Name = prm.ParamName, .Value = prm.ParamValue})
-                    aprS.Add(New AprSkip(prm.ParamName, SkipListValue.ALWAYS))
+                    aprP.Add(New AprParam With {.Name = paramName, .Value = prm.ParamValue})
+                    aprS.Add(New AprSkip(paramName, SkipListValue.ALWAYS))
                 Else
                     aprP.Add(findParam)
                 End If
