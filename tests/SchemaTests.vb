@@ -13,6 +13,10 @@ Public Class SchemaTests
         Return SQL2.SELECT_COUNT_FROM_TABLE(DB.GetTableName(table), where)
     End Function
 
+    Private Shared Function Value(table As dbTables, field As String, guid As String) As String
+        Return CStr(SQL2.SELECT_SCALAR_FROM_TABLE(DB.GetTableName(table), field, "GUID='" & guid & "'", GetType(String)))
+    End Function
+
     Private Shared Function MySqlColumns() As String()
         Dim sql As New StringBuilder("SELECT TABLE_NAME, COLUMN_NAME, COLUMN_TYPE, IS_NULLABLE FROM INFORMATION_SCHEMA.COLUMNS WHERE TABLE_SCHEMA=DATABASE() ORDER BY TABLE_NAME, ORDINAL_POSITION")
         Return SQL2.GetDataTable(sql).Rows.Cast(Of DataRow).Select(Function(x) String.Join(" ", x.ItemArray)).ToArray
@@ -32,6 +36,8 @@ Public Class SchemaTests
         Assert.Equal(0, Count(dbTables.ninja_keys_license_codes_phoneids))
         Assert.Throws(Of MySqlConnector.MySqlException)(Function() Count(dbTables.ninja_keys_request_license))
         Assert.Equal(New ArrayList({"LICID", "SchemeGUID"}), SQL2.MySQL.CheckDB.GetPrimaryKeys(DB.GetTableName(dbTables.ninja_poll_requests)))
+        TestDb.Insert(dbTables.ninja_contacts, "GUID", "c1", "Zip", "01234")
+        Assert.Equal("01234", Value(dbTables.ninja_contacts, "Zip", "c1"))
     End Sub
 
     <Fact>
@@ -47,10 +53,14 @@ Public Class SchemaTests
         Dim pollRequests As String = DB.GetTableName(dbTables.ninja_poll_requests)
         SQL2.MySQL.CheckDB.AddPrimaryKeys(pollRequests, New ArrayList({"LICID"}))
         SQL2.ExecuteCommand("ALTER TABLE ninja_params DROP lcid, DROP Deleted")
+        SQL2.ExecuteCommand("ALTER TABLE ninja_groups DROP params")
+        TestDb.Insert(dbTables.ninja_logs, "GUID", "l1", "reqID", "r1", "reqLIC", "")
         Queries.CheckDB.CheckDbTables(XLicense.Enums.ServerType.Secondary, True, True)
 
         Assert.Equal(New ArrayList({"LICID", "SchemeGUID"}), SQL2.MySQL.CheckDB.GetPrimaryKeys(pollRequests))
-        Assert.Equal({"GUID", "SchemeGUID", "active", "paramsType", "lcid", "messageType", "params", "RoboTimeStamp", "Deleted"}, TestDb.Columns(dbTables.ninja_params))
+        Assert.Equal({"GUID", "SchemeGUID", "active", "paramsType", "lcid", "messageType", "params", "Deleted", "RoboTimeStamp"}, TestDb.Columns(dbTables.ninja_params))
+        Assert.Equal({"GUID", "SchemeGUID", "active", "description", "priorPoll", "pollIndex", "params", "Deleted", "RoboTimeStamp"}, TestDb.Columns(dbTables.ninja_groups))
+        Assert.Equal("r1", Value(dbTables.ninja_logs, "reqID", "l1"))
         Assert.Contains("ShopArticleGUID", TestDb.Columns(dbTables.ninja_keys_license_codes))
         Dim columns As String() = MySqlColumns()
         Assert.Contains("ninja_logs reqLIC varchar(255) NO", columns)
@@ -73,6 +83,9 @@ Public Class SchemaTests
             Assert.Contains("UseCryptedParams", TestDb.Columns(dbTables.ninja_configuration))
             Assert.Equal(0, Count(dbTables.ninja_agents))
         Next
+        TestDb.Insert(dbTables.ninja_contacts, "GUID", "c1", "Zip", "01234")
+        Assert.Equal("01234", Value(dbTables.ninja_contacts, "Zip", "c1"))
+        Assert.Contains("TEXT", CStr(SQL2.GetDataTable(New StringBuilder("SELECT type FROM pragma_table_info('ninja_app_settings') WHERE name='SettingName'")).Rows(0)(0)).ToUpper)
     End Sub
 
     <Fact>
@@ -126,6 +139,8 @@ Public Class SchemaTests
         Next
         Assert.Equal(1, Count(dbTables.ninja_configuration))
         Assert.Equal(1, Count(dbTables.ninja_agents, "IsSuperAdmin=1 AND Deleted=0"))
+        Dim agent As DataRow = SQL2.SELECT_FROM_TABLE(DB.GetTableName(dbTables.ninja_agents)).Rows(0)
+        Assert.Equal({"superadmin", "agent-secret"}, {CStr(agent("LoginName")), CStr(agent("LoginPsw"))})
 
         SQL2.ExecuteCommand("UPDATE ninja_configuration SET Deleted=1")
         SQL2.ExecuteCommand("UPDATE ninja_agents SET Deleted=1")

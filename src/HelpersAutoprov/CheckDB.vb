@@ -274,13 +274,12 @@ Partial Public Class Queries
             End Sub
 
             ''' <summary>
-            ''' SettingName is the AutoID column here, and the trailing True argument sits on
-            ''' SettingType rather than on the AutoID as it does in configuration.
+            ''' The trailing True argument sits on SettingType, the key, and SettingName is text.
             ''' </summary>
             Private Shared Sub app_settings()
                 Dim fields As New ArrayList
                 fields.Add(New TableField("SettingType", FieldType.gt_SmallNumber, "0", True))
-                fields.Add(New TableField("SettingName", FieldType.gt_AutoID))
+                fields.Add(New TableField("SettingName", FieldType.gt_Text))
                 fields.Add(New TableField("SettingValue", FieldType.gt_LongString))
                 fields.Add(New TableField("SettingData", FieldType.gt_Number))
                 fields.Add(New TableField("RoboTimeStamp", FieldType.gt_Text))

@@ -112,9 +112,8 @@ Partial Public Class Queries
         lst.Add(New TableField("Email", FieldType.Memo))
         lst.Add(New TableField("WebSite", FieldType.Memo))
         lst.Add(New TableField("Street", FieldType.Varchar))
-        ' Zip is an Int, so a code with leading zeros loses them: 01234 is stored and read back as
-        ' 1234.
-        lst.Add(New TableField("Zip", FieldType.Int))
+        ' Zip is text, so a code keeps its leading zeros and letters.
+        lst.Add(New TableField("Zip", FieldType.Varchar))
         lst.Add(New TableField("City", FieldType.Varchar))
         lst.Add(New TableField("Country", FieldType.Varchar))
         lst.Add(New TableField("SDI", FieldType.Single))
@@ -169,7 +168,7 @@ Partial Public Class Queries
         lst.Add(New TableField("GUID", FieldType.Text, "", True))
         lst.Add(New TableField("SchemeGUID", FieldType.Text))
         lst.Add(New TableField("active", FieldType.Bool, "0"))
-        lst.Add(New TableField("description", FieldType.Varchar, "0"))
+        lst.Add(New TableField("description", FieldType.Varchar))
         lst.Add(New TableField("priorPoll", FieldType.Bool, "0"))
         lst.Add(New TableField("pollIndex", FieldType.Long, "0"))
         lst.Add(New TableField("params", FieldType.Memo))

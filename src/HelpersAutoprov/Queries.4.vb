@@ -130,7 +130,7 @@ Partial Public Class Queries
                 orderedFields.Add(New TPSQL.SQLite.CheckDB.TableField("GUID", TPSQL.SQLite.CheckDB.FieldType.TEXT, "", True, False))
                 orderedFields.Add(New TPSQL.SQLite.CheckDB.TableField("SchemeGUID", TPSQL.SQLite.CheckDB.FieldType.TEXT, "", False, False))
                 orderedFields.Add(New TPSQL.SQLite.CheckDB.TableField("active", TPSQL.SQLite.CheckDB.FieldType.NUMERIC, "0", False, False))
-                orderedFields.Add(New TPSQL.SQLite.CheckDB.TableField("description", TPSQL.SQLite.CheckDB.FieldType.TEXT, "0", False, False))
+                orderedFields.Add(New TPSQL.SQLite.CheckDB.TableField("description", TPSQL.SQLite.CheckDB.FieldType.TEXT, "", False, False))
                 orderedFields.Add(New TPSQL.SQLite.CheckDB.TableField("priorPoll", TPSQL.SQLite.CheckDB.FieldType.NUMERIC, "0", False, False))
                 orderedFields.Add(New TPSQL.SQLite.CheckDB.TableField("pollIndex", TPSQL.SQLite.CheckDB.FieldType.NUMERIC, "0", False, False))
                 orderedFields.Add(New TPSQL.SQLite.CheckDB.TableField("params", TPSQL.SQLite.CheckDB.FieldType.TEXT, "", False, False))

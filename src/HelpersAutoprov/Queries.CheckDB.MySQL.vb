@@ -27,7 +27,7 @@ Partial Public Class Queries
                 aList.Add(New HelpersObnorelPublic.SQL2.MySQL.CheckDB.TableField("Email", HelpersObnorelPublic.SQL2.MySQL.CheckDB.FieldType.LineOfText, "Position", False, "", False, False, ""))
                 aList.Add(New HelpersObnorelPublic.SQL2.MySQL.CheckDB.TableField("WebSite", HelpersObnorelPublic.SQL2.MySQL.CheckDB.FieldType.LineOfText, "Email", False, "", False, False, ""))
                 aList.Add(New HelpersObnorelPublic.SQL2.MySQL.CheckDB.TableField("Street", HelpersObnorelPublic.SQL2.MySQL.CheckDB.FieldType.NameOfPerson, "WebSite", False, "", False, False, ""))
-                aList.Add(New HelpersObnorelPublic.SQL2.MySQL.CheckDB.TableField("Zip", HelpersObnorelPublic.SQL2.MySQL.CheckDB.FieldType.Number, "Street", False, "", False, False, ""))
+                aList.Add(New HelpersObnorelPublic.SQL2.MySQL.CheckDB.TableField("Zip", HelpersObnorelPublic.SQL2.MySQL.CheckDB.FieldType.NameOfPerson, "Street", False, "", False, False, ""))
                 aList.Add(New HelpersObnorelPublic.SQL2.MySQL.CheckDB.TableField("City", HelpersObnorelPublic.SQL2.MySQL.CheckDB.FieldType.NameOfPerson, "Zip", False, "", False, False, ""))
                 aList.Add(New HelpersObnorelPublic.SQL2.MySQL.CheckDB.TableField("Country", HelpersObnorelPublic.SQL2.MySQL.CheckDB.FieldType.NameOfPerson, "City", False, "", False, False, ""))
                 aList.Add(New HelpersObnorelPublic.SQL2.MySQL.CheckDB.TableField("SDI", HelpersObnorelPublic.SQL2.MySQL.CheckDB.FieldType.SortKeyIndex, "Country", False, "", False, False, ""))
@@ -103,7 +103,7 @@ Partial Public Class Queries
                 aList.Add(New HelpersObnorelPublic.SQL2.MySQL.CheckDB.TableField("description", HelpersObnorelPublic.SQL2.MySQL.CheckDB.FieldType.NameOfPerson, "active", False, "", False, False, ""))
                 aList.Add(New HelpersObnorelPublic.SQL2.MySQL.CheckDB.TableField("priorPoll", HelpersObnorelPublic.SQL2.MySQL.CheckDB.FieldType.Boolean, "description", False, "", False, False, ""))
                 aList.Add(New HelpersObnorelPublic.SQL2.MySQL.CheckDB.TableField("pollIndex", HelpersObnorelPublic.SQL2.MySQL.CheckDB.FieldType.SortKeyIndex, "priorPoll", False, "", False, False, ""))
-                aList.Add(New HelpersObnorelPublic.SQL2.MySQL.CheckDB.TableField("params", HelpersObnorelPublic.SQL2.MySQL.CheckDB.FieldType.LineOfText, "pollForceMessage", False, "", False, False, ""))
+                aList.Add(New HelpersObnorelPublic.SQL2.MySQL.CheckDB.TableField("params", HelpersObnorelPublic.SQL2.MySQL.CheckDB.FieldType.LineOfText, "pollIndex", False, "", False, False, ""))
                 aList.Add(New HelpersObnorelPublic.SQL2.MySQL.CheckDB.TableField("Deleted", HelpersObnorelPublic.SQL2.MySQL.CheckDB.FieldType.Boolean, "params", False, "", False, False, ""))
                 aList.Add(New HelpersObnorelPublic.SQL2.MySQL.CheckDB.TableField("RoboTimeStamp", HelpersObnorelPublic.SQL2.MySQL.CheckDB.FieldType.TimeStamp, "Deleted", True, "", False, False, ""))
                 HelpersObnorelPublic.SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_groups), aList)
@@ -113,7 +113,7 @@ Partial Public Class Queries
 #Region "logs"
             ''' <summary>
             ''' Brings the logs table to the listed columns. Before that check runs, it resizes
-            ''' reqLIC and drops reqID with direct SQL.
+            ''' reqLIC and retypes reqID with direct SQL, keeping their data.
             ''' </summary>
             Private Shared Sub logs()
                 ' Kept in a local because the two ALTER statements and the final check all use the
@@ -157,8 +157,8 @@ Partial Public Class Queries
                 End Try
                 Try
                     ' When the table has no reqID column this statement throws. The empty Catch
-                    ' lets the method go on to the check.
-                    Dim query = String.Format("ALTER TABLE {0} DROP reqID;", tblNinjaLogs)
+                    ' lets the method go on to the check, which adds it.
+                    Dim query = String.Format("ALTER TABLE {0} MODIFY {1} {2};", tblNinjaLogs, "reqID", "VARCHAR(64)")
                     HelpersObnorelPublic.SQL2.ExecuteCommand(query)
                 Catch ex As Exception
                 End Try
@@ -226,7 +226,7 @@ Partial Public Class Queries
                 aList.Add(New HelpersObnorelPublic.SQL2.MySQL.CheckDB.TableField("lcid", HelpersObnorelPublic.SQL2.MySQL.CheckDB.FieldType.Number, "paramsType", False, "", False, False, ""))
                 aList.Add(New HelpersObnorelPublic.SQL2.MySQL.CheckDB.TableField("messageType", HelpersObnorelPublic.SQL2.MySQL.CheckDB.FieldType.SortKeyIndex, "lcid", False, "", False, False, ""))
                 aList.Add(New HelpersObnorelPublic.SQL2.MySQL.CheckDB.TableField("params", HelpersObnorelPublic.SQL2.MySQL.CheckDB.FieldType.LineOfText, "messageType", False, "", False, False, ""))
-                aList.Add(New HelpersObnorelPublic.SQL2.MySQL.CheckDB.TableField("Deleted", HelpersObnorelPublic.SQL2.MySQL.CheckDB.FieldType.Boolean, "messageXML", False, "", False, False, ""))
+                aList.Add(New HelpersObnorelPublic.SQL2.MySQL.CheckDB.TableField("Deleted", HelpersObnorelPublic.SQL2.MySQL.CheckDB.FieldType.Boolean, "params", False, "", False, False, ""))
                 aList.Add(New HelpersObnorelPublic.SQL2.MySQL.CheckDB.TableField("RoboTimeStamp", HelpersObnorelPublic.SQL2.MySQL.CheckDB.FieldType.TimeStamp, "Deleted", True, "", False, False, ""))
                 HelpersObnorelPublic.SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_params), aList)
             End Sub

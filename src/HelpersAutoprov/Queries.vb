@@ -154,7 +154,8 @@ Partial Public Class Queries
 
         ''' <summary>
         ''' An agent with IsSuperAdmin set is seeded only when no agent has Deleted=0. Soft-deleting
-        ''' every agent causes a new one to be seeded on the next call.
+        ''' every agent causes a new one to be seeded on the next call. Its login name and password
+        ''' are the settings DefaultAgentLoginName and DefaultAgentLoginPsw.
         ''' </summary>
         Public Shared Sub CheckDefaultAgent()
             Dim t As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_agents)
@@ -168,8 +169,8 @@ Partial Public Class Queries
                 fields.Add(New SQL2.FieldValue("isSuperAdmin", 1))
                 fields.Add(New SQL2.FieldValue("Rights", ""))
                 fields.Add(New SQL2.FieldValue("Schemes", ""))
-                fields.Add(New SQL2.FieldValue("LoginName", "1"))
-                fields.Add(New SQL2.FieldValue("LoginPsw", "1"))
+                fields.Add(New SQL2.FieldValue("LoginName", System.Configuration.ConfigurationManager.AppSettings("DefaultAgentLoginName")))
+                fields.Add(New SQL2.FieldValue("LoginPsw", System.Configuration.ConfigurationManager.AppSettings("DefaultAgentLoginPsw")))
                 fields.Add(New SQL2.FieldValue("Salutation", 0))
                 fields.Add(New SQL2.FieldValue("Firstname", "Super"))
                 fields.Add(New SQL2.FieldValue("Lastname", "Admin"))
