@@ -65,7 +65,6 @@ Partial Public Class Queries
       ''' columns.
       ''' </summary>
       Private Shared Sub poll_counter()
-        Dim tableName As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_poll_counter)
         Dim fields As New ArrayList
 
         fields.Add(New SQL2.MySQL.CheckDB.TableField("GUID",              FieldType.cGUID,           "",                  False, "", True,  False, ""))
@@ -76,7 +75,7 @@ Partial Public Class Queries
         fields.Add(New SQL2.MySQL.CheckDB.TableField("CreatedDate",       FieldType.cDateClassic,    "PollCount",         False, "", False, False, ""))
         fields.Add(New SQL2.MySQL.CheckDB.TableField("RoboTimeStamp",     FieldType.cRoboTimeStamp,  "CreatedDate",       False, "", False, False, ""))
 
-        SQL2.CheckDBTable(tableName, fields)
+        SQL2.CheckDBTable(DB.GetTableName(AutoprovConsts.dbTables.ninja_poll_counter), fields)
 
       End Sub
 
@@ -171,11 +170,9 @@ Partial Public Class Queries
           fields.Add(New SQL2.MySQL.CheckDB.TableField("ShopArticleGUID",             FieldType.cGUID,  "ShopInvoiceGUID",  False, "", False, False, ""))
         End If
 
-        ' IIf returns Object, so CStr turns the predecessor name back into a String. Both branches
-        ' are literals, so IIf evaluating both of them costs nothing. With the flag set, the order
-        ' is GUID, CustomerGUID, ShopCustomerGUID, ShopInvoiceGUID, ShopArticleGUID,
-        ' CustomerNumber. Without it, the order is GUID, CustomerNumber.
-        fields.Add(New SQL2.MySQL.CheckDB.TableField("CustomerNumber",          FieldType.cGUID, CStr(IIf(useInternRequest, "ShopArticleGUID", "GUID")), False, "", False, False, ""))
+        ' With the flag set, the order is GUID, CustomerGUID, ShopCustomerGUID, ShopInvoiceGUID,
+        ' ShopArticleGUID, CustomerNumber. Without it, the order is GUID, CustomerNumber.
+        fields.Add(New SQL2.MySQL.CheckDB.TableField("CustomerNumber",          FieldType.cGUID, If(useInternRequest, "ShopArticleGUID", "GUID"), False, "", False, False, ""))
 
         fields.Add(New SQL2.MySQL.CheckDB.TableField("InvoiceNumber",           FieldType.cGUID,          "CustomerNumber",  False, "", False, False, ""))
         fields.Add(New SQL2.MySQL.CheckDB.TableField("SchemeGUID",              FieldType.cGUID,          "InvoiceNumber",   False, "", False, False, ""))

@@ -86,8 +86,8 @@ Partial Public Class Queries
         Private Shared Function UpdateAccountCredentials() As Boolean
             Dim ret As Boolean = False
 
-            Dim accountTable As String = String.Format(DB.GetTableName(AutoprovConsts.dbTables.ninja_accounts))
-            Dim accountCredentialsTable As String = String.Format(DB.GetTableName(AutoprovConsts.dbTables.ninja_account_credentials))
+            Dim accountTable As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_accounts)
+            Dim accountCredentialsTable As String = DB.GetTableName(AutoprovConsts.dbTables.ninja_account_credentials)
 
             ' Both tables are read whole into memory once. The per-account lookup below runs
             ' against the in-memory credentials table, not the database.

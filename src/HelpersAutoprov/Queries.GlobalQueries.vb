@@ -218,7 +218,7 @@ Partial Public Class Queries
             Dim table As DataTable = GetDataTable(sql)
             For Each row As DataRow In table.Rows
                 Dim cleanParams As String = Params.GetCleanParams(row("params"), False)
-                Dim salt As String = Params.GetParamValue(cleanParams, String.Format("\WebApp\ParamSalt", 0), Params.paramsListDelimiter.ParamsSeparator)
+                Dim salt As String = Params.GetParamValue(cleanParams, "\WebApp\ParamSalt", Params.paramsListDelimiter.ParamsSeparator)
                 ' In VB a comparison with "" treats Nothing as empty, so only brands with a
                 ' non-empty salt are returned.
                 If salt > "" Then salts.Add(New AutoprovLibs.v2.Structures.BrandParamSalt(CStr(row("GUID")), salt))
@@ -272,8 +272,7 @@ Partial Public Class Queries
             ' detect.
             Dim dc_Where As String = String.Format("RoboTimeStamp>'{0}'", HelpersObnorelPublic.Common.MySqlDate(timeStamp, True))
             Dim table As DataTable = SELECT_FROM_TABLE(Queries.dbTables.LicenseCodes, dc_Where, "")
-            Dim list As List(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes) = HelpersObnorelPublic.Data.DataTableToList(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes)(table)
-            Return list
+            Return HelpersObnorelPublic.Data.DataTableToList(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes)(table)
         End Function
 
         ''' <summary>
@@ -285,15 +284,13 @@ Partial Public Class Queries
 
             Dim dc_Where As String = String.Format("GUID IN ({0})", HelpersObnorelPublic.Common.ArrayToString(arrGUIDs, ",", "'", "'"))
             Dim table As DataTable = SELECT_FROM_TABLE(Queries.dbTables.LicenseCodes, dc_Where, "")
-            Dim list As List(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes) = HelpersObnorelPublic.Data.DataTableToList(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes)(table)
-            Return list
+            Return HelpersObnorelPublic.Data.DataTableToList(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes)(table)
         End Function
 
         Public Shared Function GetLicenseCodesParams(timeStamp As DateTime) As List(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes_params)
             Dim dc_Where As String = String.Format("RoboTimeStamp>'{0}'", HelpersObnorelPublic.Common.MySqlDate(timeStamp, True))
             Dim table As DataTable = SELECT_FROM_TABLE(Queries.dbTables.LicenseCodesParams, dc_Where, "")
-            Dim list As List(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes_params) = HelpersObnorelPublic.Data.DataTableToList(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes_params)(table)
-            Return list
+            Return HelpersObnorelPublic.Data.DataTableToList(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes_params)(table)
         End Function
 
         Public Shared Function GetLicenseCodesParams(arrGUIDs As ArrayList) As List(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes_params)
@@ -301,15 +298,13 @@ Partial Public Class Queries
 
             Dim dc_Where As String = String.Format("GUID IN ({0})", HelpersObnorelPublic.Common.ArrayToString(arrGUIDs, ",", "'", "'"))
             Dim table As DataTable = SELECT_FROM_TABLE(Queries.dbTables.LicenseCodesParams, dc_Where, "")
-            Dim list As List(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes_params) = HelpersObnorelPublic.Data.DataTableToList(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes_params)(table)
-            Return list
+            Return HelpersObnorelPublic.Data.DataTableToList(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes_params)(table)
         End Function
 
         Public Shared Function GetLicenseCodesPhoneIDs(timeStamp As DateTime) As List(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes_phoneids)
             Dim dc_Where As String = String.Format("RoboTimeStamp>'{0}'", HelpersObnorelPublic.Common.MySqlDate(timeStamp, True))
             Dim table As DataTable = SELECT_FROM_TABLE(Queries.dbTables.LicenseCodesPhoneIDs, dc_Where, "")
-            Dim list As List(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes_phoneids) = HelpersObnorelPublic.Data.DataTableToList(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes_phoneids)(table)
-            Return list
+            Return HelpersObnorelPublic.Data.DataTableToList(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes_phoneids)(table)
         End Function
 
         Public Shared Function GetLicenseCodesPhoneIDs(arrGUIDs As ArrayList) As List(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes_phoneids)
@@ -317,22 +312,19 @@ Partial Public Class Queries
 
             Dim dc_Where As String = String.Format("GUID IN ({0})", HelpersObnorelPublic.Common.ArrayToString(arrGUIDs, ",", "'", "'"))
             Dim table As DataTable = SELECT_FROM_TABLE(Queries.dbTables.LicenseCodesPhoneIDs, dc_Where, "")
-            Dim list As List(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes_phoneids) = HelpersObnorelPublic.Data.DataTableToList(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes_phoneids)(table)
-            Return list
+            Return HelpersObnorelPublic.Data.DataTableToList(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes_phoneids)(table)
         End Function
 
         Public Shared Function GetLicenseCodesLogs(timeStamp As DateTime) As List(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes_logs)
             Dim dc_Where As String = String.Format("RoboTimeStamp>'{0}'", HelpersObnorelPublic.Common.MySqlDate(timeStamp, True))
             Dim table As DataTable = SELECT_FROM_TABLE(Queries.dbTables.LicenseCodesLogs, dc_Where, "")
-            Dim list As List(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes_logs) = HelpersObnorelPublic.Data.DataTableToList(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes_logs)(table)
-            Return list
+            Return HelpersObnorelPublic.Data.DataTableToList(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes_logs)(table)
         End Function
 
         Public Shared Function GetLicenseCodesPhoneIDsDeletes(timeStamp As DateTime) As List(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes_phoneids_deletes)
             Dim dc_Where As String = String.Format("RoboTimeStamp>'{0}'", HelpersObnorelPublic.Common.MySqlDate(timeStamp, True))
             Dim table As DataTable = SELECT_FROM_TABLE(Queries.dbTables.LicenseCodesPhoneIDsDeletes, dc_Where, "")
-            Dim list As List(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes_phoneids_deletes) = HelpersObnorelPublic.Data.DataTableToList(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes_phoneids_deletes)(table)
-            Return list
+            Return HelpersObnorelPublic.Data.DataTableToList(Of AutoprovLibs.v2.Structures.DB.ninja_keys_license_codes_phoneids_deletes)(table)
         End Function
     End Class
 
