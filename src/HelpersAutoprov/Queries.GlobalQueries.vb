@@ -200,8 +200,8 @@ Partial Public Class Queries
         End Function
 
         ''' <summary>
-        ''' Returns one salt per brand scheme (IsBrand=1) whose params of type 9 contain a ParamSalt
-        ''' entry.
+        ''' Returns one salt per brand scheme (IsBrand=1) whose editor custom params contain a
+        ''' ParamSalt entry.
         ''' </summary>
         Public Shared Function GetBrandsParamSalts() As List(Of AutoprovLibs.v2.Structures.BrandParamSalt)
             Dim sql As New StringBuilder
@@ -209,7 +209,7 @@ Partial Public Class Queries
             sql.AppendFormat("SELECT SCH.GUID, PAR.params FROM {0} AS SCH, {1} AS PAR", Queries.dbTables.Schemes, Queries.dbTables.Params)
             sql.Append(" WHERE SCH.GUID=PAR.SchemeGUID")
             sql.Append(" AND SCH.IsBrand=1")
-            sql.AppendFormat(" AND PAR.paramsType={0}", 9)
+            sql.AppendFormat(" AND PAR.paramsType={0}", CInt(Enums.ParamsTypes.EditorCustomParams))
             ' With MySQL a literal backslash in a LIKE pattern needs four in the SQL text. The
             ' string literal halves them, then LIKE treats the remaining pair as one escaped
             ' backslash, so "\WebApp\ParamSalt" becomes "\\\\WebApp\\\\ParamSalt". The LIKE is
