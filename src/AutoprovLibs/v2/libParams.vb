@@ -133,8 +133,7 @@ Public Class libParams
             Public Class xwcg_group
                 Implements ICloneable
                 Public Function Clone() As Object Implements ICloneable.Clone
-                    Dim copy As xwcg_group = DirectCast(MemberwiseClone(), xwcg_group)
-                    Return copy
+                    Return MemberwiseClone()
                 End Function
                 Public Property ID As String
                 <XmlAttribute("enabled")>
@@ -308,29 +307,25 @@ Public Class libParams
     ''' </summary>
     Private Shared Function ReadBaseParams(maxProxies As Integer) As Structures.BaseParams
         Dim paramTypes As Structures.BaseParams.Enums.xwcg_param_type() = {Structures.BaseParams.Enums.xwcg_param_type.TextBox, Structures.BaseParams.Enums.xwcg_param_type.Password, Structures.BaseParams.Enums.xwcg_param_type.CheckBox, Structures.BaseParams.Enums.xwcg_param_type.DropDownList, Structures.BaseParams.Enums.xwcg_param_type.TextBoxFile, Structures.BaseParams.Enums.xwcg_param_type.TextArea}
-        Dim baseParams As Structures.BaseParams
         Dim fileName As String = IO.Path.Combine("C:\NinjaAutoprovAppData\", _baseParamsFileName)
 
         Dim readFileError As Exception = Nothing
         Dim xmlContent As String = InOut.ReadTextData(fileName, readFileError)
         If readFileError IsNot Nothing Then Throw readFileError
 
-        Dim tempBaseParams As Structures.BaseParams = HelpersObnorelPublic.Data.XMLtoGeneric(Of Structures.BaseParams)(xmlContent, "xwcg", Nothing)
+        Dim baseParams As Structures.BaseParams = HelpersObnorelPublic.Data.XMLtoGeneric(Of Structures.BaseParams)(xmlContent, "xwcg", Nothing)
 
         ' The XML holds numeric codes in tempType/tempDataType, which are converted here. A failed
         ' TryParse is ignored and leaves the enum at 0. Numeric strings parse even when no member
         ' has that value.
-        For Each radiobox In tempBaseParams.Params.RadioBoxes
-            Dim tempType As String = CStr(radiobox.tempType)
-            Dim success As Boolean = [Enum].TryParse(tempType, radiobox.Type)
+        For Each radiobox In baseParams.Params.RadioBoxes
+            [Enum].TryParse(CStr(radiobox.tempType), radiobox.Type)
         Next
 
-        For Each grp In tempBaseParams.Params.Groups
+        For Each grp In baseParams.Params.Groups
             For Each prm In grp.Params
-                Dim tempType As String = CStr(prm.tempType)
-                Dim successType As Boolean = [Enum].TryParse(tempType, prm.Type)
-                Dim tempDataType As String = CStr(prm.tempDataType)
-                Dim successDataType As Boolean = [Enum].TryParse(tempDataType, prm.DataType)
+                [Enum].TryParse(CStr(prm.tempType), prm.Type)
+                [Enum].TryParse(CStr(prm.tempDataType), prm.DataType)
 
                 ' Only the text between the first and second "=" becomes the value. For example,
                 ' "\A\B=x=y" gives ParamValue "x". A Value without "=" leaves ParamValue unset.
@@ -349,11 +344,11 @@ Public Class libParams
 
         ' The filter uses exact "<>" while the Find below uses Common.StringsEqual. Only a GroupId
         ' exactly equal to "AccountManagment" keeps its ID, and the clones inherit that same ID.
-        For Each grp In tempBaseParams.Params.Groups.FindAll(Function(x) x.GroupId <> "AccountManagment")
+        For Each grp In baseParams.Params.Groups.FindAll(Function(x) x.GroupId <> "AccountManagment")
             grp.ID = Common.NewGUID(16)
         Next
 
-        Dim groupAccountManagment As Structures.BaseParams.xwcg_group = tempBaseParams.Params.Groups.Find(Function(x) Common.StringsEqual(x.GroupId, "AccountManagment"))
+        Dim groupAccountManagment As Structures.BaseParams.xwcg_group = baseParams.Params.Groups.Find(Function(x) Common.StringsEqual(x.GroupId, "AccountManagment"))
         If groupAccountManagment IsNot Nothing Then
             Dim accountManagmentId As String = groupAccountManagment.GroupId
             Dim accountManagmentLabel As String = groupAccountManagment.GroupLabel
@@ -369,14 +364,14 @@ Public Class libParams
                 groupAM.IsAccountManagment = True
                 groupAM.AccountManagmentIndex = n
 
-                tempBaseParams.Params.Groups.Add(groupAM)
+                baseParams.Params.Groups.Add(groupAM)
             Next
             ' The template is removed only after all copies are appended, so the copies sit at the
             ' end of Groups in index order.
-            tempBaseParams.Params.Groups.Remove(groupAccountManagment)
+            baseParams.Params.Groups.Remove(groupAccountManagment)
         End If
 
-        For Each group In tempBaseParams.Params.Groups.FindAll(Function(x) x.Enabled)
+        For Each group In baseParams.Params.Groups.FindAll(Function(x) x.Enabled)
             ' Only enabled params with a name in enabled groups are exported, and only of the
             ' editable types in paramTypes. Separator rows and hidden types are skipped.
             For Each prm In group.Params.FindAll(Function(x) x.Enabled And x.ParamName > "" And Array.IndexOf(paramTypes, x.Type) > -1)
@@ -387,11 +382,10 @@ Public Class libParams
                 If group.IsAccountManagment Then
                     paramName = String.Format("\Accounts\Account_{0}\", group.AccountManagmentIndex) & prm.ParamName.Substring("\Accounts\Account\".Length)
                 End If
-                tempBaseParams.AprParams.Add(New AprParam With {.Name = paramName, .Value = prm.ParamValue, .Type = prm.Type})
+                baseParams.AprParams.Add(New AprParam With {.Name = paramName, .Value = prm.ParamValue, .Type = prm.Type})
             Next
         Next
 
-        baseParams = tempBaseParams
         Return baseParams
     End Function
 
@@ -410,9 +404,7 @@ Public Class libParams
     ''' </summary>
     Public Shared Sub OverrideParams(ByRef params As List(Of AprParam), overrideParams As List(Of AprParam))
         For Each item In overrideParams
-            Dim newItem As AprParam = item
-            ' The loop variable is copied to a local for use in the lambda.
-            Dim findItem As AprParam = params.Find(Function(x) Common.StringsEqual(x.Name, newItem.Name))
+            Dim findItem As AprParam = params.Find(Function(x) Common.StringsEqual(x.Name, item.Name))
             If findItem Is Nothing Then
                 params.Add(item)
             Else
@@ -603,8 +595,7 @@ Public Class libParams
     ''' </summary>
     Public Sub ConcatParams(paramsExtended As List(Of AprParamExtended))
         For Each item In paramsExtended
-            Dim newItem As AprParamExtended = item
-            Dim findItem As AprParam = AprParams.Find(Function(x) Common.StringsEqual(x.Name, newItem.Name))
+            Dim findItem As AprParam = AprParams.Find(Function(x) Common.StringsEqual(x.Name, item.Name))
             If findItem Is Nothing Then
                 If item.AppendParamIfNotExists Then
                     AprParams.Add(New AprParam With {.Name = item.Name, .Value = item.Value})
@@ -622,8 +613,7 @@ Public Class libParams
     ''' </summary>
     Public Sub ConcatSkips(skips As List(Of AprSkip))
         For Each item In skips
-            Dim newItem As AprSkip = item
-            Dim findItem As AprSkip = AprSkipList.Find(Function(x) Common.StringsEqual(x.Name, newItem.Name))
+            Dim findItem As AprSkip = AprSkipList.Find(Function(x) Common.StringsEqual(x.Name, item.Name))
             If findItem Is Nothing Then
                 AprSkipList.Add(New AprSkip(item.Name, item.ValueType))
             Else
@@ -667,18 +657,16 @@ Public Class libParams
         AprSkipList = AprSkipList.OrderBy(Function(x) x.Name).ToList
         AprParams = AprParams.OrderBy(Function(x) x.Name).ToList
         ' THE GREAT \SKIPLIST=
-        Dim aprSkipListStr As String
-        Dim skipListStr As New ArrayList
+        Dim skipListItems As New ArrayList
         For Each item In AprSkipList
-            skipListStr.Add(String.Format("{0}={1}", item.Name, item.Value))
+            skipListItems.Add(String.Format("{0}={1}", item.Name, item.Value))
         Next
         Dim aprParamsOut As New ArrayList
-        aprParamsOut.Add(Common.ArrayToString(skipListStr, "::"))
+        aprParamsOut.Add(Common.ArrayToString(skipListItems, "::"))
         For Each item In AprParams
             aprParamsOut.Add(String.Format("{0}={1}", item.Name, item.Value))
         Next
-        aprSkipListStr = Common.ArrayToString(aprParamsOut, "|")
-        Return aprSkipListStr
+        Return Common.ArrayToString(aprParamsOut, "|")
     End Function
 #End Region
 
