@@ -376,13 +376,13 @@ Public Class Cloud
                                                     .licenseData = license}
             Dim XmlData As Xml.XmlDocument = HelpersObnorelPublic.Data.GenericToXML(Of Response_Licensing)(GenericData, "EnterpriseCloudResponse")
 
-            Dim StringData As Byte() = HelpersObnorelPublic.XML.Converts.XmlDocToBytes(XmlData)
+            Dim XmlBytes As Byte() = HelpersObnorelPublic.XML.Converts.XmlDocToBytes(XmlData)
             If Current.Request.Url.Query.Contains("do_not_encrypt_response") Then
-                ResponseBYTE(StringData, "data.xml", ResponseType.INLINEFILE, System.Text.Encoding.UTF8)
+                ResponseBYTE(XmlBytes, "data.xml", ResponseType.INLINEFILE, System.Text.Encoding.UTF8)
             End If
-            Dim EncryptedStringData As Byte() = AESCrypto.Encryption.Bytes2Bytes(StringData)
+            Dim EncryptedXmlBytes As Byte() = AESCrypto.Encryption.Bytes2Bytes(XmlBytes)
 
-            ResponseBYTE(EncryptedStringData, "data.exml", ResponseType.INLINEFILE, System.Text.Encoding.UTF8)
+            ResponseBYTE(EncryptedXmlBytes, "data.exml", ResponseType.INLINEFILE, System.Text.Encoding.UTF8)
 
         End Sub
 
@@ -734,9 +734,7 @@ Public Class Cloud
 
             Dim inString = "sessionid=65412vsv213;schemeguid=b45c9d00c8b7478083eb4c58fb73e6bf;brandid=100;partnerid=12940;machineid=JAr93I1WBBZlBXj1Ay0VbjtwOuN7Y7ZL;prevmachineid=0hYbtIod2ydFBllOV6eNCFybk4MxJCUt;lcid=1033;id=;customernumber=4060000;licensekey=<LICENSE_KEY>;parentwindow=splashscreen"
 
-            Dim outString As String = AESCrypto.Encryption.String2String(inString)
-
-            ResponseString(outString)
+            ResponseString(AESCrypto.Encryption.String2String(inString))
         End Sub
 
 
